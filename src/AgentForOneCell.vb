@@ -76,7 +76,8 @@ Public Class AgentForOneCell
                 ' From the 11th entry on, the cell gets the fixed trial notice instead of
                 ' mStrValue.
                 xlsRange.Value(Missing.Value) = "お試し版機能制御"
-            Else
+            ElseIf oneInfo.mStrValue <> "" Then
+                ' An empty mStrValue keeps what SetInfoBase wrote, such as mFormula.
                 xlsRange.Value(Missing.Value) = oneInfo.mStrValue
             End If
 

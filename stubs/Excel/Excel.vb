@@ -274,12 +274,13 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>The one value goes into every cell: text, number, date or Boolean.</summary>
+        ''' <summary>The one value replaces what every cell holds: text, number, date or Boolean; "" empties it.</summary>
         Public WriteOnly Property Value(Optional RangeValueDataType As Object = Nothing) As Object
             Set(value As Object)
                 For Each cell As ICell In EachCell()
-                    If value Is Nothing OrElse TypeOf value Is DBNull Then
-                        cell.SetCellType(CellType.Blank)
+                    cell.SetCellType(CellType.Blank)
+                    If value Is Nothing OrElse TypeOf value Is DBNull OrElse value.Equals("") Then
+                        Continue For
                     ElseIf TypeOf value Is Boolean Then
                         cell.SetCellValue(CBool(value))
                     ElseIf TypeOf value Is Date Then
