@@ -61,6 +61,8 @@ Public Class AgentForRangingCells
         '   決定したセルに対して依頼文字を設定する
         '------------------------------------
         For Each oneInfo In mInfoList
+            ' From the 6th entry on, a value is replaced by the trial notice.
+            cntTest += 1
             '------------------------------------
             '   該当セル設定
             '------------------------------------

@@ -264,17 +264,21 @@ Public Class PowerExcelTests
     End Sub
 
     <Fact>
-    Public Sub RangingCellsFillsEveryCellMergesOnJoinAndKeepsCellsWithoutAValue()
+    Public Sub RangingCellsFillsEveryCellMergesOnJoinKeepsCellsWithoutAValueAndFromThe6thEntryWritesTheTrialNotice()
         AddCell(5, 1, "keep")
         Dim list As List(Of AgentForRangingCells.ArgumentInfo) = excel.AgentForRangingCells.ArgumentList
         list.Add(New AgentForRangingCells.ArgumentInfo With {.mIntStartRow = 1, .mIntStartCol = 1, .mIntEndRow = 2, .mIntEndCol = 2, .mStrValue = "J", .mIsJoin = True})
         list.Add(New AgentForRangingCells.ArgumentInfo With {.mIntStartRow = 3, .mIntStartCol = 1, .mIntEndRow = 3, .mIntEndCol = 2, .mStrValue = "S"})
         list.Add(New AgentForRangingCells.ArgumentInfo With {.mIntStartRow = 5, .mIntStartCol = 1, .mIntEndRow = 5, .mIntEndCol = 1, .mBackColor = ColorInfoEnum.color黄})
+        For row As Integer = 6 To 8
+            list.Add(New AgentForRangingCells.ArgumentInfo With {.mIntStartRow = row, .mIntStartCol = 1, .mIntEndRow = row, .mIntEndCol = 1, .mStrValue = "v" & row})
+        Next
         Dim sheet As ISheet = Run()
 
         Assert.Equal({"A1:B2"}, Enumerable.Range(0, sheet.NumMergedRegions).Select(Function(i) sheet.GetMergedRegion(i).FormatAsString()))
         Assert.Equal({"J", "S", "S", "keep"}, {TestBook.Text(sheet, 1, 1), TestBook.Text(sheet, 3, 1), TestBook.Text(sheet, 3, 2), TestBook.Text(sheet, 5, 1)})
         Assert.Equal(NPOI.HSSF.Util.HSSFColor.Yellow.Index, Cell(sheet, 5, 1).CellStyle.FillForegroundColor)
+        Assert.Equal({"v7", "お試し版機能制御"}, {TestBook.Text(sheet, 7, 1), TestBook.Text(sheet, 8, 1)})
     End Sub
 
     <Fact>
