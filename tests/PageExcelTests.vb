@@ -76,11 +76,9 @@ Public Class PageExcelTests
 
     <Fact>
     Public Sub TemplateSheetIsCopiedFromTheOpenedBookAndThe7thHeadEntryWritesTheTrialNotice()
-        Dim form As New PowerExcel With {.FilePath = folder.PathOf("form.xls"), .SheetName = "Form", .FileMode = PowerExcel.FileModeEnum.NewFileCreateAndNomalSave}
-        form.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 2, .mIntCol = 5, .mStrValue = "帳票"})
-        form.RunOperation()
         excel.FileMode = PowerExcel.FileModeEnum.OpenFileAndNomalSave
-        excel.TemplateFilePath = form.FilePath
+        excel.TemplateFilePath = folder.Form(Sub(form) form.AgentForOneCell.ArgumentList.Add(
+            New AgentForOneCell.ArgumentInfo With {.mIntRow = 2, .mIntCol = 5, .mStrValue = "帳票"}))
         excel.TemplateSheetName = "Form"
         For col As Integer = 1 To 7
             AddHead(col, "Code")

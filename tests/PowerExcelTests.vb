@@ -50,6 +50,12 @@ Public Class PowerExcelTests
         Return info
     End Function
 
+    Private Sub OpenTemplate(file As String, sheetName As String)
+        excel.FileMode = PowerExcel.FileModeEnum.OpenFileAndNomalSave
+        excel.TemplateFilePath = file
+        excel.TemplateSheetName = sheetName
+    End Sub
+
     Private Sub AddCell(row As Integer, col As Integer, value As String)
         excel.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = row, .mIntCol = col, .mStrValue = value})
     End Sub
@@ -153,13 +159,8 @@ Public Class PowerExcelTests
     ''' <summary>The template's merged B3:C3, on the row under the start row, makes column B step over C.</summary>
     <Fact>
     Public Sub OpenedTemplateSheetIsRenamedAndItsMergedSpanIsSteppedOver()
-        Dim form As New PowerExcel With {.FilePath = folder.PathOf("form.xls"), .SheetName = "Form", .FileMode = PowerExcel.FileModeEnum.NewFileCreateAndNomalSave}
-        form.AgentForRangingCells.ArgumentList.Add(New AgentForRangingCells.ArgumentInfo With {
-            .mIntStartRow = 3, .mIntStartCol = 2, .mIntEndRow = 3, .mIntEndCol = 3, .mIsJoin = True})
-        form.RunOperation()
-        excel.FileMode = PowerExcel.FileModeEnum.OpenFileAndNomalSave
-        excel.TemplateFilePath = form.FilePath
-        excel.TemplateSheetName = "Form"
+        OpenTemplate(folder.Form(Sub(form) form.AgentForRangingCells.ArgumentList.Add(New AgentForRangingCells.ArgumentInfo With {
+            .mIntStartRow = 3, .mIntStartCol = 2, .mIntEndRow = 3, .mIntEndCol = 3, .mIsJoin = True})), "Form")
         AddTable(Sales({"E", "a", 1, "x"}, {"W", "b", 2, "y"}), 2, 1).mDtColumns.Add(New DtColumn With {.mColName = "Memo", .mIsDelete = True})
         Dim sheet As ISheet = Run()
 
@@ -171,8 +172,7 @@ Public Class PowerExcelTests
 
     <Fact>
     Public Sub MissingTemplateFileGivesANewBook()
-        excel.FileMode = PowerExcel.FileModeEnum.OpenFileAndNomalSave
-        excel.TemplateFilePath = folder.PathOf("none.xls")
+        OpenTemplate(folder.PathOf("none.xls"), Nothing)
         AddCell(1, 1, "new")
         Dim sheet As ISheet = Run()
         Assert.Equal(1, sheet.Workbook.NumberOfSheets)
@@ -181,12 +181,8 @@ Public Class PowerExcelTests
 
     <Fact>
     Public Sub TemplateSheetNameTheBookLacksAddsANewSheetAfterTheLast()
-        Dim form As New PowerExcel With {.FilePath = folder.PathOf("form.xls"), .SheetName = "Form", .FileMode = PowerExcel.FileModeEnum.NewFileCreateAndNomalSave}
-        form.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 1, .mIntCol = 1, .mStrValue = "form"})
-        form.RunOperation()
-        excel.FileMode = PowerExcel.FileModeEnum.OpenFileAndNomalSave
-        excel.TemplateFilePath = form.FilePath
-        excel.TemplateSheetName = "Missing"
+        OpenTemplate(folder.Form(Sub(form) form.AgentForOneCell.ArgumentList.Add(
+            New AgentForOneCell.ArgumentInfo With {.mIntRow = 1, .mIntCol = 1, .mStrValue = "form"})), "Missing")
         AddCell(2, 2, "added")
         Dim sheet As ISheet = Run()
         Assert.Equal(1, sheet.Workbook.GetSheetIndex(sheet))

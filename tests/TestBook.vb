@@ -12,6 +12,15 @@ Public Class TestBook
         Return Path.Combine(Folder, name)
     End Function
 
+    ''' <summary>Saves form.xls, whose one sheet "Form" the given agents fill, to serve as a template.</summary>
+    Public Function Form(fill As Action(Of ALRIVIK.PowerExcel.PowerExcel)) As String
+        Dim excel As New ALRIVIK.PowerExcel.PowerExcel With {.FilePath = PathOf("form.xls"), .SheetName = "Form",
+            .FileMode = ALRIVIK.PowerExcel.PowerExcel.FileModeEnum.NewFileCreateAndNomalSave}
+        fill(excel)
+        excel.RunOperation()
+        Return excel.FilePath
+    End Function
+
     Public Shared Function Read(file As String) As IWorkbook
         Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
             Return New NPOI.HSSF.UserModel.HSSFWorkbook(stream)
