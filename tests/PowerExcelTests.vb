@@ -238,11 +238,11 @@ Public Class PowerExcelTests
             .mFontColor = ColorInfoEnum.color赤, .mBackColor = ColorInfoEnum.color黄, .mIsWrapText = True, .mIsShrinkToFit = True,
             .mHoriAlign = Microsoft.Office.Interop.Excel.XlHAlign.xlHAlignCenter, .mVertAlign = Microsoft.Office.Interop.Excel.XlVAlign.xlVAlignTop,
             .mBorderInfo = BorderTypeEnum.B02_下線, .mBorderWeightInfo = BorderWeightTypeEnum.B02_下線だけ中線})
-        excel.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 2, .mIntCol = 1, .mFormula = "=1+2"})
+        excel.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 2, .mIntCol = 1, .mFormula = "=SUM(A4:A5)"})
         excel.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 3, .mIntCol = 1, .mStrValue = "2024/1/2",
             .mCellFormat = CellFormatEnum.DateFormat})
         For row As Integer = 4 To 11
-            AddCell(row, 1, "v" & row)
+            AddCell(row, 1, CStr(row * 10))
         Next
         Dim sheet As ISheet = Run()
 
@@ -254,9 +254,21 @@ Public Class PowerExcelTests
                      {style.FillForegroundColor.ToString(), style.WrapText.ToString(), style.ShrinkToFit.ToString(),
                       style.Alignment.ToString(), style.VerticalAlignment.ToString(), Edges(sheet, 1, 1)})
         Assert.Equal("styled", TestBook.Text(sheet, 1, 1))
-        Assert.Equal(3.0, Cell(sheet, 2, 1).NumericCellValue)
+        Assert.Equal(90.0, Cell(sheet, 2, 1).NumericCellValue)
         Assert.Equal("yyyy/m/d", Cell(sheet, 3, 1).CellStyle.GetDataFormatString())
-        Assert.Equal({"v10", "お試し版機能制御"}, {TestBook.Text(sheet, 10, 1), TestBook.Text(sheet, 11, 1)})
+        Assert.Equal(New Date(2024, 1, 2), Cell(sheet, 3, 1).DateCellValue)
+        Assert.Equal({"100", "お試し版機能制御"}, {TestBook.Text(sheet, 10, 1), TestBook.Text(sheet, 11, 1)})
+    End Sub
+
+    <Fact>
+    Public Sub OneCellTextThatReadsAsANumberIsSavedAsANumberUnlessItsFormatIsText()
+        excel.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 1, .mIntCol = 1, .mStrValue = "1234567",
+            .mCellFormat = CellFormatEnum.MoneyFormat})
+        excel.AgentForOneCell.ArgumentList.Add(New AgentForOneCell.ArgumentInfo With {.mIntRow = 2, .mIntCol = 1, .mStrValue = "007",
+            .mCellFormat = CellFormatEnum.StringFormat})
+        Dim sheet As ISheet = Run()
+        Assert.Equal(1234567.0, Cell(sheet, 1, 1).NumericCellValue)
+        Assert.Equal("007", Cell(sheet, 2, 1).StringCellValue)
     End Sub
 
     <Fact>

@@ -1,10 +1,13 @@
 ' Stand-in for Microsoft Excel, which src/ reaches over COM and which cannot run here. It is built as
 ' the assembly Microsoft.Office.Interop.Excel and holds only the members that src/ calls; each does
 ' Excel's work for real on an .xls (BIFF8) book held by NPOI. Indexes are 1-based, as in Excel.
+Imports System.Globalization
 Imports System.IO
 Imports System.Reflection
 Imports NPOI.HSSF.UserModel
 Imports NPOI.SS
+Imports NPOI.SS.Formula
+Imports NPOI.SS.Formula.Udf
 Imports NPOI.SS.UserModel
 Imports NPOI.SS.Util
 
@@ -100,11 +103,31 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>Calculates the formulas, as Excel does on saving, then writes the .xls.</summary>
         Public Sub SaveAs(Filename As String, Optional FileFormat As XlFileFormat = XlFileFormat.xlWorkbookNormal)
-            Book.GetCreationHelper().CreateFormulaEvaluator().EvaluateAll()
+            Call New Evaluator(Book).EvaluateAll()
             Using stream As New FileStream(Filename, FileMode.Create)
                 Book.Write(stream)
             End Using
         End Sub
+
+        ''' <summary>NPOI's evaluator with every cell final, so that it records no dependencies between
+        ''' cells: its dependency cache takes hash codes as indexes, and under Mono they can be negative.
+        ''' Only NPOI's one-argument constructor sets the workbook that EvaluateAll reads.</summary>
+        Private Class Evaluator
+            Inherits HSSFFormulaEvaluator
+
+            Public Sub New(book As IWorkbook)
+                MyBase.New(book, New EveryCellFinal, UDFFinder.DEFAULT)
+                workbook = book
+            End Sub
+        End Class
+
+        Private Class EveryCellFinal
+            Inherits IStabilityClassifier
+
+            Public Overrides Function IsCellFinal(sheetIndex As Integer, rowIndex As Integer, columnIndex As Integer) As Boolean
+                Return True
+            End Function
+        End Class
 
         ''' <summary>Drops the book; nothing is saved.</summary>
         Public Sub Close(Optional SaveChanges As Boolean = False)
@@ -274,11 +297,13 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
         End Property
 
-        ''' <summary>The one value replaces what every cell holds: text, number, date or Boolean; "" empties it.</summary>
+        ''' <summary>The one value replaces what every cell holds: text, number, date or Boolean; "" empties it.
+        ''' Text is read as if typed, unless the cell's number format is "@".</summary>
         Public WriteOnly Property Value(Optional RangeValueDataType As Object = Nothing) As Object
-            Set(value As Object)
+            Set(typed As Object)
                 For Each cell As ICell In EachCell()
                     cell.SetCellType(CellType.Blank)
+                    Dim value As Object = If(TypeOf typed Is String AndAlso cell.CellStyle.GetDataFormatString() <> "@", AsTyped(CStr(typed)), typed)
                     If value Is Nothing OrElse TypeOf value Is DBNull OrElse value.Equals("") Then
                         Continue For
                     ElseIf TypeOf value Is Boolean Then
@@ -296,6 +321,14 @@ Namespace Microsoft.Office.Interop.Excel
                 Next
             End Set
         End Property
+
+        ''' <summary>Text that reads as a number or as a y/m/d date becomes one, as in Excel; other text stays.</summary>
+        Private Shared Function AsTyped(text As String) As Object
+            Dim number As Double, day As Date
+            If Double.TryParse(text, NumberStyles.Float Or NumberStyles.AllowThousands, CultureInfo.InvariantCulture, number) Then Return number
+            If Date.TryParseExact(text, "yyyy/M/d", CultureInfo.InvariantCulture, DateTimeStyles.None, day) Then Return day
+            Return text
+        End Function
 
         ''' <summary>A text that starts with "=" is a formula; any other is a value.</summary>
         Public WriteOnly Property Formula As Object
