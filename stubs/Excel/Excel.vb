@@ -300,10 +300,11 @@ Namespace Microsoft.Office.Interop.Excel
         ''' <summary>The one value replaces what every cell holds: text, number, date or Boolean; "" empties it.
         ''' Text is read as if typed, unless the cell's number format is "@".</summary>
         Public WriteOnly Property Value(Optional RangeValueDataType As Object = Nothing) As Object
-            Set(typed As Object)
+            Set(given As Object)
+                Dim typed As Object = If(TypeOf given Is String, AsTyped(CStr(given)), given)
                 For Each cell As ICell In EachCell()
                     cell.SetCellType(CellType.Blank)
-                    Dim value As Object = If(TypeOf typed Is String AndAlso cell.CellStyle.GetDataFormatString() <> "@", AsTyped(CStr(typed)), typed)
+                    Dim value As Object = If(cell.CellStyle.GetDataFormatString() = "@", given, typed)
                     If value Is Nothing OrElse TypeOf value Is DBNull OrElse value.Equals("") Then
                         Continue For
                     ElseIf TypeOf value Is Boolean Then
