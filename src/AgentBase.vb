@@ -180,13 +180,13 @@ Public Class AgentBase
             ' 書込み
             WriteOperation()
 
-            ' This runs only after WriteOperation returns. Range first, then the Cells
+        Catch ex As Exception
+            Throw ex
+        Finally
+            ' This runs also when WriteOperation throws. Range first, then the Cells
             ' collection it was taken from, the same order RangeSet uses.
             ReleaseComObject(xlsRange)
             ReleaseComObject(xlsCells)
-
-        Catch ex As Exception
-            Throw ex
         End Try
     End Sub
 
@@ -313,7 +313,7 @@ Public Class AgentBase
             ' syntax.
             Case CellFormatEnum.MoneyFormat
                 ' 通貨
-                pxlsRange.NumberFormat = "\#,##0"
+                pxlsRange.NumberFormat = "\¥#,##0"
             Case CellFormatEnum.DateFormat
                 ' 日付(yyyy/m/d形式)
                 pxlsRange.NumberFormatLocal = "yyyy/m/d"
@@ -988,10 +988,10 @@ Public Class AgentBase
         ''' <remarks></remarks>
         color白
         ''' <summary>
-        ''' 茶(35)
+        ''' 茶(53)
         ''' </summary>
         ''' <remarks></remarks>
-        color茶 = 35
+        color茶 = 53
         ''' <summary>
         ''' オリーブ(52)
         ''' </summary>

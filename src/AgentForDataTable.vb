@@ -452,15 +452,16 @@ Public Class AgentForDataTable
     ''' <remarks></remarks>
     Private Function getActGroupValue(row As DataRow, oneInfo As ArgumentInfo) As List(Of String)
 
-        ' Values are listed in the table's column order, not in mGroupColumn order. Null becomes
-        ' "", so null and an empty string count as equal.
+        ' Values are listed in mGroupColumn order, as IsGroupValuePaint reads them. Null, and a
+        ' group column the table lacks, become "", so they count as equal to an empty string.
         Dim rt As New List(Of String)
 
-        For Each col As DataColumn In oneInfo.mDtMain.Columns
+        For Each grpCol As DataColumn In oneInfo.mGroupColumn
+            If oneInfo.mDtMain.Columns.Contains(grpCol.ColumnName) = False Then rt.Add("")
             '------------------------------------
             '   Group項目を取得
             '------------------------------------
-            For Each grpCol As DataColumn In oneInfo.mGroupColumn
+            For Each col As DataColumn In oneInfo.mDtMain.Columns
 
                 ' Columns are matched by name, so mGroupColumn may hold DataColumn objects from
                 ' another table with the same names.
@@ -516,8 +517,7 @@ Public Class AgentForDataTable
         flg = False
         Dim intPnt As Integer = 0
         For Each grpCol As DataColumn In oneInfo.mGroupColumn
-            ' lstAct is indexed by position in mGroupColumn, so the two line up only when
-            ' mGroupColumn lists columns in the table's order. Example: groups (A, B) and rows
+            ' lstAct is indexed by position in mGroupColumn. Example: groups (A, B) and rows
             ' (x,1), (x,2), (x,2). Row 2 writes B but not A, and row 3 writes neither.
             If lstAct.Item(intPnt) <> lstBef.Item(intPnt) Then
                 '------------------------------------

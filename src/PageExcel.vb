@@ -134,11 +134,11 @@ Public Class PageExcel
             PowerExcelCommon.ReleaseComObject(Of Object)(Me.xlsSheets)
 
             'HACK: ブックを閉じる時に、勝手に保存されてしまう（警告を無効にしても） 
-            Me.xlsBook.Close(False)
+            If Me.xlsBook IsNot Nothing Then Me.xlsBook.Close(False)
 
             PowerExcelCommon.ReleaseComObject(Of Object)(Me.xlsBook)
             PowerExcelCommon.ReleaseComObject(Of Object)(Me.xlsBooks)
-            Me.xlsApplication.Quit()
+            If Me.xlsApplication IsNot Nothing Then Me.xlsApplication.Quit()
             PowerExcelCommon.ReleaseComObject(Of Object)(Me.xlsApplication)
 
             Me.xlsRange = Nothing

@@ -91,6 +91,7 @@ Public Class PowerExcel
             Return Me.mAgDataTable
         End Get
         Set(ByVal value As AgentForDataTable)
+            Me.lstAgent = Me.lstAgent.ConvertAll(Function(agent) If(agent Is Me.mAgDataTable, value, agent))
             Me.mAgDataTable = value
         End Set
     End Property
@@ -99,6 +100,7 @@ Public Class PowerExcel
             Return Me.mAgOneCell
         End Get
         Set(ByVal value As AgentForOneCell)
+            Me.lstAgent = Me.lstAgent.ConvertAll(Function(agent) If(agent Is Me.mAgOneCell, value, agent))
             Me.mAgOneCell = value
         End Set
     End Property
@@ -107,6 +109,7 @@ Public Class PowerExcel
             Return Me.mAgRangingCells
         End Get
         Set(ByVal value As AgentForRangingCells)
+            Me.lstAgent = Me.lstAgent.ConvertAll(Function(agent) If(agent Is Me.mAgRangingCells, value, agent))
             Me.mAgRangingCells = value
         End Set
     End Property
@@ -115,6 +118,7 @@ Public Class PowerExcel
             Return Me.mAgOneColumn
         End Get
         Set(ByVal value As AgentForOneColumn)
+            Me.lstAgent = Me.lstAgent.ConvertAll(Function(agent) If(agent Is Me.mAgOneColumn, value, agent))
             Me.mAgOneColumn = value
         End Set
     End Property
@@ -159,13 +163,13 @@ Public Class PowerExcel
             PowerExcelCommon.ReleaseComObject(Of Sheets)(Me.xlsSheets)
 
             'HACK: ブックを閉じた時に、勝手に保存されてしまう（警告を無効にしても） 
-            Me.xlsBook.Close(False)
+            If Me.xlsBook IsNot Nothing Then Me.xlsBook.Close(False)
 
             PowerExcelCommon.ReleaseComObject(Of Workbook)(Me.xlsBook)
             PowerExcelCommon.ReleaseComObject(Of Workbooks)(Me.xlsBooks)
             ' Quit comes after the book references are released. Excel does not exit while
             ' references to it remain.
-            Me.xlsApplication.Quit()
+            If Me.xlsApplication IsNot Nothing Then Me.xlsApplication.Quit()
             PowerExcelCommon.ReleaseComObject(Of Application)(Me.xlsApplication)
 
             Me.xlsRange = Nothing

@@ -115,6 +115,13 @@ Public Class PageExcelTests
     End Sub
 
     <Fact>
+    Public Sub ATemplateThatCannotBeOpenedStopsTheRunWithItsOwnError()
+        excel.FileMode = PowerExcel.FileModeEnum.OpenFileAndNomalSave
+        excel.TemplateFilePath = folder.PathOf("missing.xls")
+        Assert.Throws(Of FileNotFoundException)(Sub() excel.RunOperation())
+    End Sub
+
+    <Fact>
     Public Sub NextSheetIsRefused()
         Assert.Equal("PageExcelクラスでこのメソッドは使用できません、DtHeadの行数分シートが作成される仕様です",
                      Assert.Throws(Of Exception)(Sub() excel.NextSheet("x")).Message)

@@ -70,6 +70,13 @@ Public Class PowerExcelTests
     End Sub
 
     <Fact>
+    Public Sub AnAgentAssignedThroughItsPropertyIsTheOneThatWrites()
+        excel.AgentForOneCell = New AgentForOneCell
+        AddCell(1, 1, "Title")
+        Assert.Equal("Title", TestBook.Text(Run(), 1, 1))
+    End Sub
+
+    <Fact>
     Public Sub DataTableWritesHeaderAndFiveRowsAndBoxesTheWholeTable()
         Dim rows As New List(Of Object())
         For i As Integer = 1 To 7
@@ -92,20 +99,23 @@ Public Class PowerExcelTests
         Assert.Equal("", TestBook.Text(sheet, 2, 5))
     End Sub
 
-    <Fact>
-    Public Sub GroupColumnsLeaveARepeatedValueBlankAndAutoFitWidens()
+    <Theory>
+    <InlineData("Region Item", "East/a/1 /b/2 //3 West coast office/b/4")>
+    <InlineData("Branch Item Region", "East/a/1 East/b/2 //3 West coast office//4")>
+    Public Sub GroupColumnsLeaveAValueBlankThatRepeatsWithTheGroupsListedBeforeItAndAutoFitWidens(groups As String, expected As String)
         Dim table As DataTable = Sales({"East", "a", 1, "x"}, {"East", "b", 2, "x"}, {"East", "b", 3, "x"}, {"West coast office", "b", 4, "x"})
         Dim info = AddTable(table, 1, 1)
         info.mIsHeader = False
         info.mIsAutoFit = True
-        info.mGroupColumn.Add(table.Columns("Region"))
-        info.mGroupColumn.Add(table.Columns("Item"))
+        For Each name As String In groups.Split(" "c)
+            info.mGroupColumn.Add(If(table.Columns(name), New DataColumn(name)))
+        Next
         Dim sheet As ISheet = Run()
         Dim written As New List(Of String)
         For row As Integer = 1 To 4
             written.Add(TestBook.Text(sheet, row, 1) & "/" & TestBook.Text(sheet, row, 2) & "/" & TestBook.Text(sheet, row, 3))
         Next
-        Assert.Equal({"East/a/1", "/b/2", "//3", "West coast office/b/4"}, written)
+        Assert.Equal(expected, String.Join(" ", written))
         Assert.True(sheet.GetColumnWidth(0) > sheet.GetColumnWidth(9))
     End Sub
 
@@ -125,7 +135,7 @@ Public Class PowerExcelTests
             Dim style As ICellStyle = Cell(sheet, row, 4).CellStyle
             Assert.True(style.GetFont(sheet.Workbook).IsBold)
             Assert.Equal(NPOI.HSSF.Util.HSSFColor.Red.Index, style.GetFont(sheet.Workbook).Color)
-            Assert.Equal("\#,##0", style.GetDataFormatString())
+            Assert.Equal("\¥#,##0", style.GetDataFormatString())
             Assert.Equal(HorizontalAlignment.Right, style.Alignment)
         Next
         Assert.False(Cell(sheet, 1, 3).CellStyle.GetFont(sheet.Workbook).IsBold)
@@ -268,6 +278,7 @@ Public Class PowerExcelTests
             .mCellFormat = CellFormatEnum.StringFormat})
         Dim sheet As ISheet = Run()
         Assert.Equal(1234567.0, Cell(sheet, 1, 1).NumericCellValue)
+        Assert.Equal("¥1,234,567", TestBook.Text(sheet, 1, 1))
         Assert.Equal("007", Cell(sheet, 2, 1).StringCellValue)
     End Sub
 
