@@ -338,24 +338,24 @@ Public Class AgentBase
            ByVal IsHead As Boolean)
         Dim xlsBorders As Excel.Borders
         Dim xlsBorder As Excel.Border = Nothing
-        Dim X As String
+        Dim strWeightEnum As String
         ' The weight starts thin and becomes medium only when the name of the Btype member
         ' contains the marker text. Renaming a BorderWeightTypeEnum member therefore changes
         ' which borders come out medium.
         Dim weight As Excel.XlBorderWeight = Excel.XlBorderWeight.xlThin
-        X = Btype.ToString()
+        strWeightEnum = Btype.ToString()
         ' With IsHead True, B04_囲みとヘッダが中線 gives medium because it contains "ヘッダ". B02_下線だけ中線
         ' stays thin. B08_全て中線 is medium on either branch.
         If IsHead Then
-            If X.IndexOf("ヘッダ") >= 0 Or _
-               X.IndexOf("全て中線") >= 0 Then
+            If strWeightEnum.IndexOf("ヘッダ") >= 0 Or _
+               strWeightEnum.IndexOf("全て中線") >= 0 Then
                 weight = Excel.XlBorderWeight.xlMedium
             End If
         Else
             ' With IsHead False, any member whose name contains "囲み" gives medium. That covers
             ' B03 to B07.
-            If X.IndexOf("囲み") >= 0 Or _
-               X.IndexOf("全て中線") >= 0 Then
+            If strWeightEnum.IndexOf("囲み") >= 0 Or _
+               strWeightEnum.IndexOf("全て中線") >= 0 Then
                 weight = Excel.XlBorderWeight.xlMedium
             End If
         End If
@@ -417,14 +417,14 @@ Public Class AgentBase
            ByVal Bptn As BorderWeightChangeEnum)
         Dim xlsBorders As Excel.Borders
         Dim xlsBorder As Excel.Border = Nothing
-        Dim X As String
+        Dim strWeightEnum As String
         Dim weight As Excel.XlBorderWeight = Excel.XlBorderWeight.xlThin
 
-        X = Btype.ToString()
+        strWeightEnum = Btype.ToString()
         ' "横線" is not a substring of "横点線". So B06_囲みとヘッダと横点線が中線 leaves solid inner
         ' horizontals thin and makes only the dashed ones medium.
-        If X.IndexOf("横線") >= 0 Or _
-           X.IndexOf("全て中線") >= 0 Then
+        If strWeightEnum.IndexOf("横線") >= 0 Or _
+           strWeightEnum.IndexOf("全て中線") >= 0 Then
             weight = Excel.XlBorderWeight.xlMedium
         End If
 
@@ -454,14 +454,14 @@ Public Class AgentBase
            ByVal Bptn As BorderWeightChangeEnum)
         Dim xlsBorders As Excel.Borders
         Dim xlsBorder As Excel.Border = Nothing
-        Dim X As String
+        Dim strWeightEnum As String
         Dim weight As Excel.XlBorderWeight = Excel.XlBorderWeight.xlThin
 
-        X = Btype.ToString()
+        strWeightEnum = Btype.ToString()
         ' The marker "横点線" matches B06 and B08 only, so this weight is independent of the
         ' solid horizontal lines.
-        If X.IndexOf("横点線") >= 0 Or _
-           X.IndexOf("全て中線") >= 0 Then
+        If strWeightEnum.IndexOf("横点線") >= 0 Or _
+           strWeightEnum.IndexOf("全て中線") >= 0 Then
             weight = Excel.XlBorderWeight.xlMedium
         End If
 
@@ -490,14 +490,14 @@ Public Class AgentBase
            ByVal Bptn As BorderWeightChangeEnum)
         Dim xlsBorders As Excel.Borders
         Dim xlsBorder As Excel.Border = Nothing
-        Dim X As String
+        Dim strWeightEnum As String
         Dim weight As Excel.XlBorderWeight = Excel.XlBorderWeight.xlThin
 
-        X = Btype.ToString()
+        strWeightEnum = Btype.ToString()
         ' Medium only for B07_囲みとヘッダと縦線が中線 and B08_全て中線. Every other member draws thin inner
         ' verticals unless WeightChange raises them.
-        If X.IndexOf("縦線") >= 0 Or _
-           X.IndexOf("全て中線") >= 0 Then
+        If strWeightEnum.IndexOf("縦線") >= 0 Or _
+           strWeightEnum.IndexOf("全て中線") >= 0 Then
             weight = Excel.XlBorderWeight.xlMedium
         End If
         ' 罫線の変更パターン
@@ -521,36 +521,36 @@ Public Class AgentBase
     Protected Sub WriteBorderUnder( _
            ByVal Btype As BorderWeightTypeEnum, _
            ByVal Bptn As BorderWeightChangeEnum)
-        Dim xlsBrds As Excel.Borders
-        Dim xlsBrd As Excel.Border = Nothing
-        Dim X As String
+        Dim xlsBorders As Excel.Borders
+        Dim xlsBorder As Excel.Border = Nothing
+        Dim strWeightEnum As String
         Dim weight As Excel.XlBorderWeight = Excel.XlBorderWeight.xlThin
 
-        X = Btype.ToString()
+        strWeightEnum = Btype.ToString()
         ' "下線" appears only in B02_下線だけ中線 among the weight types, so B08 is the only other
         ' member that gives a medium underline.
-        If X.IndexOf("下線") >= 0 Or _
-           X.IndexOf("全て中線") >= 0 Then
+        If strWeightEnum.IndexOf("下線") >= 0 Or _
+           strWeightEnum.IndexOf("全て中線") >= 0 Then
             weight = Excel.XlBorderWeight.xlMedium
         End If
         ' 罫線の変更パターン
         weight = WeightChange(Bptn, weight)
 
         ' 指定された罫線をセット
-        xlsBrds = xlsRange.Borders
+        xlsBorders = xlsRange.Borders
         ' bottom
-        xlsBrd = xlsBrds.Item(Excel.XlBordersIndex.xlEdgeBottom)
+        xlsBorder = xlsBorders.Item(Excel.XlBordersIndex.xlEdgeBottom)
         ' Only the bottom edge of the whole range is set. In a multi-row range the rows above
         ' get no line.
-        xlsBrd.LineStyle = Excel.XlLineStyle.xlContinuous
-        xlsBrd.Weight = weight
+        xlsBorder.LineStyle = Excel.XlLineStyle.xlContinuous
+        xlsBorder.Weight = weight
 
         ' 開放
-        ReleaseComObject(xlsBrds)
-        ReleaseComObject(xlsBrd)
+        ReleaseComObject(xlsBorders)
+        ReleaseComObject(xlsBorder)
 
         ' 開放
-        ReleaseComObject(xlsBrds)
+        ReleaseComObject(xlsBorders)
     End Sub
     ''' <summary>
     ''' 罫線太さ変更
@@ -656,28 +656,28 @@ Public Class AgentBase
             ' The alignments above are written every time, even when left at their defaults:
             ' general horizontally and centre vertically. Borders are skipped only for
             ' B01_罫線なし, which is the first member and therefore 0.
-            Dim X As String = oneInfo.mBorderInfo.ToString()
+            Dim strBorderEnum As String = oneInfo.mBorderInfo.ToString()
             ' The border type is read from the text of the member's name. Each marker found
             ' adds its own set of lines, so one type can trigger several calls.
-            If X.IndexOf("下線") >= 0 Then
+            If strBorderEnum.IndexOf("下線") >= 0 Then
                 WriteBorderUnder(oneInfo.mBorderWeightInfo, oneInfo.mBorderWeightChangeInfo)
             End If
             ' Every member from B03 to B17 contains "囲む", including the header variants. All
             ' of them get the outer edges drawn with IsHead False.
-            If X.IndexOf("囲む") >= 0 Then
+            If strBorderEnum.IndexOf("囲む") >= 0 Then
                 WriteBorderAll(oneInfo.mBorderWeightInfo, oneInfo.mBorderWeightChangeInfo)
             End If
             ' "横線" does not match the dashed types such as B05_囲む_横点線. Those get only
             ' WriteBorderHorizDash below, not both.
-            If X.IndexOf("横線") >= 0 Then
+            If strBorderEnum.IndexOf("横線") >= 0 Then
                 WriteBorderHoriz(oneInfo.mBorderWeightInfo, oneInfo.mBorderWeightChangeInfo)
             End If
             ' No BorderTypeEnum member contains both horizontal markers, so solid and dashed
             ' inner lines are never both drawn on one range.
-            If X.IndexOf("横点線") >= 0 Then
+            If strBorderEnum.IndexOf("横点線") >= 0 Then
                 WriteBorderHorizDash(oneInfo.mBorderWeightInfo, oneInfo.mBorderWeightChangeInfo)
             End If
-            If X.IndexOf("縦線") >= 0 Then
+            If strBorderEnum.IndexOf("縦線") >= 0 Then
                 WriteBorderVert(oneInfo.mBorderWeightInfo, oneInfo.mBorderWeightChangeInfo)
             End If
         End If

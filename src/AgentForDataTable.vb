@@ -186,8 +186,8 @@ Public Class AgentForDataTable
             '------------------------------------
             '   列機能の編集
             '------------------------------------
-            Dim intColStopIdx As Integer = rowIdx + oneInfo.mDtMain.Rows.Count
-            PaintColumn(oneInfo, intColStopIdx)
+            Dim intStopRowIdx As Integer = rowIdx + oneInfo.mDtMain.Rows.Count
+            PaintColumn(oneInfo, intStopRowIdx)
             '------------------------------------
             '   記録部の記入
             '------------------------------------
@@ -212,9 +212,9 @@ Public Class AgentForDataTable
                     ' again after each column.
                     PowerExcelCommon.ReleaseComObject(xlsRange)
                     Dim xlsColumns As Object = xlsSheet.Columns
-                    Dim xlsColmlimn As Object = CType(xlsColumns, Excel.Range).Item(intIdx, Missing.Value)
-                    CType(xlsColmlimn, Excel.Range).AutoFit()
-                    PowerExcelCommon.ReleaseComObject(xlsColmlimn)
+                    Dim xlsColumn As Object = CType(xlsColumns, Excel.Range).Item(intIdx, Missing.Value)
+                    CType(xlsColumn, Excel.Range).AutoFit()
+                    PowerExcelCommon.ReleaseComObject(xlsColumn)
                     PowerExcelCommon.ReleaseComObject(xlsColumns)
                     PowerExcelCommon.ReleaseComObject(xlsRange)
                 Next
@@ -259,10 +259,10 @@ Public Class AgentForDataTable
             ' RangeSet runs on every pass because GetNextColIndex moves xlsRange to its probe row.
             RangeSet(rowIdx, colIdx)                '再設定
             If oneInfo.mHeaderColor <> AgentBase.ColorInfoEnum.color指定しない Then
-                Dim xlsIntarior As Excel.Interior = xlsRange.Interior
+                Dim xlsInterior As Excel.Interior = xlsRange.Interior
                 ' The enum value is used directly as an Excel palette ColorIndex.
-                xlsIntarior.ColorIndex = CInt(oneInfo.mHeaderColor)
-                PowerExcelCommon.ReleaseComObject(xlsIntarior)
+                xlsInterior.ColorIndex = CInt(oneInfo.mHeaderColor)
+                PowerExcelCommon.ReleaseComObject(xlsInterior)
             End If
             xlsRange.Value(Missing.Value) = lstColCaption.Item(intcolCnt)
 
@@ -593,11 +593,11 @@ Public Class AgentForDataTable
     ''' </summary>
     ''' <param name="oneInfo">ArgumentInfo</param>
     ''' <remarks></remarks>
-    Private Sub PaintColumn(oneInfo As ArgumentInfo, ByRef rowIdx As Integer)
+    Private Sub PaintColumn(oneInfo As ArgumentInfo, ByRef intStopRowIdx As Integer)
 
-        ' The rowIdx parameter here is the stop index. The last row formatted is rowIdx - 1.
+        ' The last row formatted is intStopRowIdx - 1.
         Dim intStartColWk As Integer
-        Dim intStoptColWk As Integer
+        Dim intStopColWk As Integer
 
         '------------------------------------
         '   列の指定で書式を反映する
@@ -608,8 +608,8 @@ Public Class AgentForDataTable
             ' merges, mIntCol 2 gives column 4.
             intStartColWk = GetActiveColIndex(oneInfo, oneCol.mIntCol + oneInfo.mIntStartCol - 1)
             ' The stop is one before the next column, so a merged span is formatted as a whole.
-            intStoptColWk = GetNextColIndex(oneInfo, intStartColWk) - 1
-            RangeSet(oneInfo.mIntStartRow, intStartColWk, rowIdx - 1, intStoptColWk)
+            intStopColWk = GetNextColIndex(oneInfo, intStartColWk) - 1
+            RangeSet(oneInfo.mIntStartRow, intStartColWk, intStopRowIdx - 1, intStopColWk)
 
             If oneCol.mColAutoFit = True Then xlsRange.AutoFit()
             ' -1 leaves the width as it is. The width is set after AutoFit, so when both are given

@@ -57,21 +57,21 @@ Public Class AgentForOneColumn
             PowerExcelCommon.ReleaseComObject(xlsRange)
             ' xlsRange is released before this, because only the column object is used here.
             Dim xlsColumns As Object = xlsSheet.Columns
-            Dim xlsColmlimn As Object = CType(xlsColumns, Excel.Range).Item(oneInfo.mIntCol, Missing.Value)
+            Dim xlsColumn As Object = CType(xlsColumns, Excel.Range).Item(oneInfo.mIntCol, Missing.Value)
 
             If oneInfo.mColWidth <> -1 Then
-                CType(xlsColmlimn, Excel.Range).ColumnWidth = oneInfo.mColWidth     '列幅
+                CType(xlsColumn, Excel.Range).ColumnWidth = oneInfo.mColWidth     '列幅
             End If
 
             ' AutoFit runs after the fixed width, so when both are set the autofit result wins.
             If oneInfo.mColAutoFit = True Then
-                CType(xlsColmlimn, Excel.Range).AutoFit()
+                CType(xlsColumn, Excel.Range).AutoFit()
             End If
 
             '------------------------------------
             '   終了処理
             '------------------------------------
-            PowerExcelCommon.ReleaseComObject(xlsColmlimn)
+            PowerExcelCommon.ReleaseComObject(xlsColumn)
             PowerExcelCommon.ReleaseComObject(xlsColumns)
             ' The shared range is released at the end of each pass as well.
             PowerExcelCommon.ReleaseComObject(CObj(xlsRange))

@@ -259,17 +259,17 @@ Public Class PowerExcel
 
                 Me.xlsSheet = Me.xlsSheets.Item(Me.mTemplateSheetName)
             Catch ex As Exception
-                Dim newSheet As Worksheet
-                Dim xx As Object
-                Dim newSheets As Sheets
+                Dim lastSheet As Worksheet
+                Dim addedSheet As Object
+                Dim bookSheets As Sheets
 
-                newSheet = Me.xlsSheets.Item(Me.xlsSheets.Count)
-                newSheets = Me.xlsBook.Sheets
-                xx = newSheets.Add(, newSheet)
+                lastSheet = Me.xlsSheets.Item(Me.xlsSheets.Count)
+                bookSheets = Me.xlsBook.Sheets
+                addedSheet = bookSheets.Add(, lastSheet)
 
-                PowerExcelCommon.ReleaseComObject(Of Worksheet)(newSheet)
-                PowerExcelCommon.ReleaseComObject(Of Object)(xx)
-                PowerExcelCommon.ReleaseComObject(Of Sheets)(newSheets)
+                PowerExcelCommon.ReleaseComObject(Of Worksheet)(lastSheet)
+                PowerExcelCommon.ReleaseComObject(Of Object)(addedSheet)
+                PowerExcelCommon.ReleaseComObject(Of Sheets)(bookSheets)
 
                 Me.xlsSheet = Me.xlsBook.ActiveSheet
             End Try
