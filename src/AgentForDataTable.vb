@@ -211,9 +211,9 @@ Public Class AgentForDataTable
                     ' xlsRange is released before the sheet's Columns collection is taken, and
                     ' again after each column.
                     PowerExcelCommon.ReleaseComObject(xlsRange)
-                    Dim xlsColumns As Object = xlsSheet.Columns
-                    Dim xlsColumn As Object = CType(xlsColumns, Excel.Range).Item(intIdx, Missing.Value)
-                    CType(xlsColumn, Excel.Range).AutoFit()
+                    Dim xlsColumns As Excel.Range = xlsSheet.Columns
+                    Dim xlsColumn As Excel.Range = xlsColumns.Item(intIdx, Missing.Value)
+                    xlsColumn.AutoFit()
                     PowerExcelCommon.ReleaseComObject(xlsColumn)
                     PowerExcelCommon.ReleaseComObject(xlsColumns)
                     PowerExcelCommon.ReleaseComObject(xlsRange)
@@ -221,7 +221,7 @@ Public Class AgentForDataTable
             End If
             ' The shared range is released once per table, so the next table starts without a
             ' leftover reference.
-            PowerExcelCommon.ReleaseComObject(CObj(xlsRange))
+            PowerExcelCommon.ReleaseComObject(xlsRange)
         Next
 
     End Sub
@@ -261,7 +261,7 @@ Public Class AgentForDataTable
             If oneInfo.mHeaderColor <> AgentBase.ColorInfoEnum.color指定しない Then
                 Dim xlsInterior As Excel.Interior = xlsRange.Interior
                 ' The enum value is used directly as an Excel palette ColorIndex.
-                xlsInterior.ColorIndex = CInt(oneInfo.mHeaderColor)
+                xlsInterior.ColorIndex = oneInfo.mHeaderColor
                 PowerExcelCommon.ReleaseComObject(xlsInterior)
             End If
             xlsRange.Value(Missing.Value) = lstColCaption.Item(intcolCnt)

@@ -56,16 +56,16 @@ Public Class AgentForOneColumn
             '------------------------------------
             PowerExcelCommon.ReleaseComObject(xlsRange)
             ' xlsRange is released before this, because only the column object is used here.
-            Dim xlsColumns As Object = xlsSheet.Columns
-            Dim xlsColumn As Object = CType(xlsColumns, Excel.Range).Item(oneInfo.mIntCol, Missing.Value)
+            Dim xlsColumns As Excel.Range = xlsSheet.Columns
+            Dim xlsColumn As Excel.Range = xlsColumns.Item(oneInfo.mIntCol, Missing.Value)
 
             If oneInfo.mColWidth <> -1 Then
-                CType(xlsColumn, Excel.Range).ColumnWidth = oneInfo.mColWidth     '列幅
+                xlsColumn.ColumnWidth = oneInfo.mColWidth     '列幅
             End If
 
             ' AutoFit runs after the fixed width, so when both are set the autofit result wins.
             If oneInfo.mColAutoFit = True Then
-                CType(xlsColumn, Excel.Range).AutoFit()
+                xlsColumn.AutoFit()
             End If
 
             '------------------------------------
@@ -74,7 +74,7 @@ Public Class AgentForOneColumn
             PowerExcelCommon.ReleaseComObject(xlsColumn)
             PowerExcelCommon.ReleaseComObject(xlsColumns)
             ' The shared range is released at the end of each pass as well.
-            PowerExcelCommon.ReleaseComObject(CObj(xlsRange))
+            PowerExcelCommon.ReleaseComObject(xlsRange)
         Next
     End Sub
 #End Region

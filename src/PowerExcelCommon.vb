@@ -10,9 +10,9 @@ Public Class PowerExcelCommon
         End If
 
         Try
-            If System.Runtime.InteropServices.Marshal.IsComObject(CObj(target)) Then
+            If System.Runtime.InteropServices.Marshal.IsComObject(target) Then
                 'HACK: 複数回呼び出していると、情報が取得されてしまう 
-                Dim count As Int32 = System.Runtime.InteropServices.Marshal.ReleaseComObject(CObj(target))
+                Dim count As Int32 = System.Runtime.InteropServices.Marshal.ReleaseComObject(target)
                 If count = 0 Then
                 Else
                     'HACK: 複数回呼び出している可能性 
