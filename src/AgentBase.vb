@@ -652,10 +652,10 @@ Public Class AgentBase
         xlsRange.VerticalAlignment = oneInfo.mVertAlign
 
         ' 罫線処理
-        If oneInfo.mBorderInfo <> 0 Then
+        If oneInfo.mBorderInfo <> BorderTypeEnum.B01_罫線なし Then
             ' The alignments above are written every time, even when left at their defaults:
             ' general horizontally and centre vertically. Borders are skipped only for
-            ' B01_罫線なし, which is the first member and therefore 0.
+            ' B01_罫線なし.
             Dim strBorderEnum As String = oneInfo.mBorderInfo.ToString()
             ' The border type is read from the text of the member's name. Each marker found
             ' adds its own set of lines, so one type can trigger several calls.
